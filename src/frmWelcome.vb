@@ -23,6 +23,8 @@ Public Class frmWelcome
 
         btnSelect.Focus()
 
+        ' Verify is attached here at run time rather than by Handles; adding a Handles clause as
+        ' well would run it twice.
         AddHandler btnContinue.Click, AddressOf btnContinue_Click
     End Sub
 
@@ -53,6 +55,13 @@ Public Class frmWelcome
             ' Index 1 is "ITR6", so that form type is preselected; the combo is a drop-down list,
             ' so the user can only switch between the two entries.
             cmbFormNo.SelectedIndex = 1
+            ' Headers in the order AddError fills the columns.
+            lvwError.Columns.Add("No.", 40)
+            lvwError.Columns.Add("Sheet", 100)
+            lvwError.Columns.Add("Row", 50)
+            lvwError.Columns.Add("Column", 55)
+            lvwError.Columns.Add("Formula in Sample", 225)
+            lvwError.Columns.Add("Formula in File", 225)
             ' The reference sample workbook is expected in the executable's own folder rather than
             ' being chosen by the user.
             strExlFile = Application.StartupPath & "\Sample-ITR-0708.xls"
@@ -89,6 +98,47 @@ Public Class frmWelcome
         ' method. Each new row starts checked, so all discrepancies are selected by default.
         lvwError.Items.Item(k - 1).Checked = True
 
+    End Sub
+
+    ''' <summary>
+    ''' Compares every formula of each sample sheet's used range with the same cell of the
+    ''' same-named sheet of the chosen workbook, and adds one row per difference.
+    ''' </summary>
+    Private Sub btnContinue_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Try
+            Dim objSheet As Object, objCell As Object
+            Dim strFormula As String
+
+            StoreExcelProcess()
+            objExcel = CreateObject("Excel.Application")
+            GetExcelProcess()
+            objSourceWB = objExcel.Workbooks.Open(strExlFile)
+            objWorkBook = objExcel.Workbooks.Open(txtExcelFilePath.Text)
+
+            pb1.Maximum = objSourceWB.Worksheets.Count
+            pb1.Value = 0
+            pb1.Visible = True
+            For i = 1 To objSourceWB.Worksheets.Count
+                strSheetname = objSourceWB.Worksheets(i).Name
+                objSheet = objWorkBook.Worksheets(strSheetname)
+                For Each objCell In objSourceWB.Worksheets(i).UsedRange.Cells
+                    If objCell.HasFormula Then
+                        strFormula = objSheet.Cells(objCell.Row, objCell.Column).Formula
+                        If objCell.Formula <> strFormula Then AddError(strSheetname, objCell.Formula, strFormula, objCell.Row, objCell.Column)
+                    End If
+                Next
+                pb1.Value = i
+                pb1.Refresh()
+            Next
+            lvwError.Visible = True
+
+            objSourceWB.Close(False)
+            objWorkBook.Close(False)
+            objExcel.Quit()
+            KillProcess()
+        Catch ex As Exception
+            MsgBox(ex.Message)
+        End Try
     End Sub
 
     Private Sub frmWelcome_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
