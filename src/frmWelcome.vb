@@ -142,7 +142,11 @@ Public Class frmWelcome
     End Sub
 
     Private Sub frmWelcome_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
-        ' Closing the window ends the whole application, not just this form.
+        ' Closing the window ends the whole application, not just this form. Mono's
+        ' Application.Exit raises Closing again, so the second time it is not called.
+        Static blnExiting As Boolean
+        If blnExiting Then Exit Sub
+        blnExiting = True
         Application.Exit()
     End Sub
 
