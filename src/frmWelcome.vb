@@ -106,7 +106,7 @@ Public Class frmWelcome
     ''' </summary>
     Private Sub btnContinue_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
-            Dim objSheet As Object, objCell As Object
+            Dim objSourceSheet As Object, objSheet As Object, objCell As Object
             Dim strFormula As String
 
             StoreExcelProcess()
@@ -119,9 +119,10 @@ Public Class frmWelcome
             pb1.Value = 0
             pb1.Visible = True
             For i = 1 To objSourceWB.Worksheets.Count
-                strSheetname = objSourceWB.Worksheets(i).Name
+                objSourceSheet = objSourceWB.Worksheets(i)
+                strSheetname = objSourceSheet.Name
                 objSheet = objWorkBook.Worksheets(strSheetname)
-                For Each objCell In objSourceWB.Worksheets(i).UsedRange.Cells
+                For Each objCell In objSourceSheet.UsedRange.Cells
                     If objCell.HasFormula Then
                         strFormula = objSheet.Cells(objCell.Row, objCell.Column).Formula
                         If objCell.Formula <> strFormula Then AddError(strSheetname, objCell.Formula, strFormula, objCell.Row, objCell.Column)
