@@ -154,7 +154,8 @@ Namespace Excel
 
         Public ReadOnly Property HasFormula As Boolean
             Get
-                Return Cell IsNot Nothing AndAlso Cell.CellType = CellType.Formula
+                Dim objCell As ICell = Cell
+                Return objCell IsNot Nothing AndAlso objCell.CellType = CellType.Formula
             End Get
         End Property
 
@@ -163,9 +164,10 @@ Namespace Excel
         ''' </summary>
         Public ReadOnly Property Formula As String
             Get
-                If HasFormula Then Return "=" & Cell.CellFormula
-                If Cell Is Nothing Then Return ""
-                Return Cell.ToString()
+                Dim objCell As ICell = Cell
+                If objCell Is Nothing Then Return ""
+                If objCell.CellType = CellType.Formula Then Return "=" & objCell.CellFormula
+                Return objCell.ToString()
             End Get
         End Property
 
