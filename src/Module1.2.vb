@@ -66,7 +66,7 @@ Module Module1
        End If
        If Not ValidateData(strFldVal, strDataType, LenVal) Then Return False
        If MaxVal <> "" Then
-           If strExlValue.Length > Val(MaxVal) Then
+           If strFldVal.Length > Val(MaxVal) Then
                Return False
            End If
        End If
@@ -192,8 +192,9 @@ Module Module1
                        Return blnSucess
                        'UDT present in xsd
                    Else
-                       ' An unknown type is reported but still falls through to Return True.
+                       ' An unknown type is reported and rejected.
                        MsgBox("Error . Data type not present")
+                       Return False
                    End If
 
                End If
@@ -309,51 +310,49 @@ Module Module1
        Dim tempStrNext As String
        ' Output always goes to C:\Temp\PrintXml.xml, which is overwritten on each call; the same
        ' path is returned.
-       Dim writeXsd As New IO.StreamWriter("C:\Temp\PrintXml.xml")
-
-
-       Dim xmlDoc As New StreamReader(strBaseFile)
-       i = 0
-       tempStrNext = "DeductSec48"
-       Do
-           tempStr = xmlDoc.ReadLine
-           If InStr(tempStr, "ITRForm:ScheduleBFLA", CompareMethod.Binary) > 0 Then SchedBFLA = True
-           ' tempStr2 still holds the previous line here, so the deduction type comes from the
-           ' line before the one being written.
-           i2 = InStr(tempStr2, "<ITRForm:Deduct", CompareMethod.Binary)
-           If i2 > 0 Then
-               DedType = Replace(Trim(tempStr2).Substring(i2 + 2), ">", "")
-           End If
-           If SchedBFLA Then
-               If InStr(tempStr, "HP>", CompareMethod.Binary) > 0 Or InStr(tempStr, "BusProfInclSpecProf>", CompareMethod.Binary) > 0 Or InStr(tempStr, "STCG>", CompareMethod.Binary) > 0 Or InStr(tempStr, "STCG>", CompareMethod.Binary) > 0 Or InStr(tempStr, "LTCG>", CompareMethod.Binary) > 0 Or InStr(tempStr, "OthSrcInclRaceHorse>", CompareMethod.Binary) > 0 Then
-                   ' Every ">" on the line gets a "1" before it, so both tags are renamed:
-                   ' "<ITRForm:HP>100</ITRForm:HP>" becomes "<ITRForm:HP1>100</ITRForm:HP1>".
-                   ' SchedBFLA is never cleared, so this applies to every later matching line.
-                   tempStr = Replace(tempStr, ">", "1>")
+       Using writeXsd As New IO.StreamWriter("C:\Temp\PrintXml.xml"), xmlDoc As New StreamReader(strBaseFile)
+           i = 0
+           tempStrNext = "DeductSec48"
+           Do
+               tempStr = xmlDoc.ReadLine
+               If InStr(tempStr, "ITRForm:ScheduleBFLA", CompareMethod.Binary) > 0 Then SchedBFLA = True
+               ' tempStr2 still holds the previous line here, so the deduction type comes from the
+               ' line before the one being written.
+               i2 = InStr(tempStr2, "<ITRForm:Deduct", CompareMethod.Binary)
+               If i2 > 0 Then
+                   DedType = Replace(Trim(tempStr2).Substring(i2 + 2), ">", "")
                End If
+               If SchedBFLA Then
+                   If InStr(tempStr, "HP>", CompareMethod.Binary) > 0 Or InStr(tempStr, "BusProfInclSpecProf>", CompareMethod.Binary) > 0 Or InStr(tempStr, "STCG>", CompareMethod.Binary) > 0 Or InStr(tempStr, "STCG>", CompareMethod.Binary) > 0 Or InStr(tempStr, "LTCG>", CompareMethod.Binary) > 0 Or InStr(tempStr, "OthSrcInclRaceHorse>", CompareMethod.Binary) > 0 Then
+                       ' Every ">" on the line gets a "1" before it, so both tags are renamed:
+                       ' "<ITRForm:HP>100</ITRForm:HP>" becomes "<ITRForm:HP1>100</ITRForm:HP1>".
+                       ' SchedBFLA is never cleared, so this applies to every later matching line.
+                       tempStr = Replace(tempStr, ">", "1>")
+                   End If
 
-           End If
-           tempStr2 = tempStr
-           ' Each opening DeductSec48 tag bumps the suffix, so the first block becomes
-           ' DeductSec481 and the second DeductSec482. Lines in between, including the closing
-           ' tag, take the current suffix.
-           If InStr(tempStr, "<ITRForm:DeductSec48>", CompareMethod.Binary) > 0 Then
-               i = i + 1
-               tempStrNext = "DeductSec48" & i
-           End If
-           tempStr = Replace(tempStr, "DeductSec48", tempStrNext)
-           tempStr = Replace(tempStr, "DedUs10Detail", "DedUs10Detail" & DedType)
-           If InStr(tempStr, "DedFromUndertaking") > 0 Then
-               writeXsd.WriteLine(Space(10) & "<ITRForm:DedFromUnder>")
-               writeXsd.WriteLine(Space(1) & tempStr)
-               writeXsd.WriteLine(Space(10) & "</ITRForm:DedFromUnder>")
-           Else
-               writeXsd.WriteLine(tempStr)
-           End If
-       Loop While tempStr IsNot Nothing
-       writeXsd.Flush()
-       writeXsd.Close()
-       xmlDoc.Close()
+               End If
+               tempStr2 = tempStr
+               ' Each opening DeductSec48 tag bumps the suffix, so the first block becomes
+               ' DeductSec481 and the second DeductSec482. Lines in between, including the closing
+               ' tag, take the current suffix.
+               If InStr(tempStr, "<ITRForm:DeductSec48>", CompareMethod.Binary) > 0 Then
+                   i = i + 1
+                   tempStrNext = "DeductSec48" & i
+               End If
+               tempStr = Replace(tempStr, "DeductSec48", tempStrNext)
+               tempStr = Replace(tempStr, "DedUs10Detail", "DedUs10Detail" & DedType)
+               If InStr(tempStr, "DedFromUndertaking") > 0 Then
+                   writeXsd.WriteLine(Space(10) & "<ITRForm:DedFromUnder>")
+                   writeXsd.WriteLine(Space(1) & tempStr)
+                   writeXsd.WriteLine(Space(10) & "</ITRForm:DedFromUnder>")
+               Else
+                   writeXsd.WriteLine(tempStr)
+               End If
+           Loop While tempStr IsNot Nothing
+           writeXsd.Flush()
+           writeXsd.Close()
+           xmlDoc.Close()
+       End Using
        Return "C:\Temp\PrintXml.xml"
    End Function
    Public Sub ChangeDate()

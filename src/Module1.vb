@@ -50,8 +50,7 @@ Module Module1
     Public strAstYr, strFinYr As String
     Public strFormNo As String
     ''' <summary>
-    ''' strExlValue is set by ValidateFld when a default replaces an empty cell, and ValidateFld
-    ''' also checks its length against MaxVal.
+    ''' strExlValue is set by ValidateFld when a default replaces an empty cell.
     ''' </summary>
     Public strPan, strCoName, strExlValue As String
     Public strWSheetPwd As String = "WORKSHEET_PASSWORD"
@@ -107,9 +106,8 @@ Module Module1
         ' module-level fields of the same names.
         If Not ValidateData(strFldVal, strDataType, LenVal) Then Return False
         If MaxVal <> "" Then
-            ' Compares the length of the module field strExlValue, not strFldVal. With MaxVal
-            ' "10", an 11-character strExlValue fails.
-            If strExlValue.Length > Val(MaxVal) Then Return False
+            ' With MaxVal "10", an 11-character value fails.
+            If strFldVal.Length > Val(MaxVal) Then Return False
         End If
 
         Return True
@@ -257,6 +255,7 @@ Module Module1
                         Return blnPatternMatch
                     Else
                         MsgBox("Error . Data type not present")
+                        Return False
                     End If
 
                 End If
@@ -416,76 +415,75 @@ Module Module1
         Dim bln48Work As Boolean = False
 
         'Create temp File
-        Dim swPrintTaxes As New StreamWriter("C:\Temp\PrintXml.xml")
-        Dim St As StreamReader
-        St = New StreamReader(strBaseFile)
+        Using swPrintTaxes As New StreamWriter("C:\Temp\PrintXml.xml"), St As New StreamReader(strBaseFile)
 
-        Dim intCount As Integer
-        Dim strEleName, strSplitFld, strNEle As String, strRowData As String
-        Dim pos As Short
+            Dim intCount As Integer
+            Dim strEleName, strSplitFld, strNEle As String, strRowData As String
+            Dim pos As Short
 
-        intCount = 0
-        strEleName = "DeductSec48"
-        Do
-            'Get rtf data
-            strRowData = St.ReadLine
+            intCount = 0
+            strEleName = "DeductSec48"
+            Do
+                'Get rtf data
+                strRowData = St.ReadLine
 
-            'if Form is ScheduleBFLA, then deleting 'HP>' inside DeductSec48
-            If InStr(strRowData, "ITRForm:ScheduleBFLA", CompareMethod.Binary) > 0 Then bln48Work = True
+                'if Form is ScheduleBFLA, then deleting 'HP>' inside DeductSec48
+                If InStr(strRowData, "ITRForm:ScheduleBFLA", CompareMethod.Binary) > 0 Then bln48Work = True
 
-            ' strNEle still holds the previous line here because it is updated only further down.
-            ' The suffix taken from a "<ITRForm:Deduct..." line stays in use for later lines until
-            ' another such line appears.
-            pos = InStr(strNEle, "<ITRForm:Deduct")
-            If pos > 0 Then strSplitFld = Replace(Trim(strNEle).Substring(pos + 2), ">", "")
+                ' strNEle still holds the previous line here because it is updated only further down.
+                ' The suffix taken from a "<ITRForm:Deduct..." line stays in use for later lines until
+                ' another such line appears.
+                pos = InStr(strNEle, "<ITRForm:Deduct")
+                If pos > 0 Then strSplitFld = Replace(Trim(strNEle).Substring(pos + 2), ">", "")
 
-            ' Once a ScheduleBFLA line has been seen, the flag stays on for every later line of
-            ' the file.
-            If bln48Work = True Then
+                ' Once a ScheduleBFLA line has been seen, the flag stays on for every later line of
+                ' the file.
+                If bln48Work = True Then
 
-                If InStr(strRowData, "HP>") > 0 Or _
-                InStr(strRowData, "BusProfInclSpecProf>") > 0 Or _
-                InStr(strRowData, "STCG>") > 0 Or _
-                InStr(strRowData, "STCG>") > 0 Or _
-                InStr(strRowData, "LTCG>") > 0 Or _
-                InStr(strRowData, "OthSrcInclRaceHorse>") > 0 Then
+                    If InStr(strRowData, "HP>") > 0 Or _
+                    InStr(strRowData, "BusProfInclSpecProf>") > 0 Or _
+                    InStr(strRowData, "STCG>") > 0 Or _
+                    InStr(strRowData, "STCG>") > 0 Or _
+                    InStr(strRowData, "LTCG>") > 0 Or _
+                    InStr(strRowData, "OthSrcInclRaceHorse>") > 0 Then
 
-                    ' Every ">" on the line gets a "1" before it, so "<ITRForm:HP>5</ITRForm:HP>"
-                    ' becomes "<ITRForm:HP1>5</ITRForm:HP1>".
-                    strRowData = Replace(strRowData, ">", "1>")
+                        ' Every ">" on the line gets a "1" before it, so "<ITRForm:HP>5</ITRForm:HP>"
+                        ' becomes "<ITRForm:HP1>5</ITRForm:HP1>".
+                        strRowData = Replace(strRowData, ">", "1>")
+                    End If
                 End If
-            End If
 
-            strNEle = strRowData
+                strNEle = strRowData
 
-            If InStr(strRowData, "<ITRForm:DeductSec48>") > 0 Then
-                intCount += 1
-                ' The counter changes only on an opening tag, so the closing tag on a later line
-                ' gets the same name: the first block becomes DeductSec481, the next DeductSec482.
-                strEleName = "DeductSec48" & intCount
-            End If
+                If InStr(strRowData, "<ITRForm:DeductSec48>") > 0 Then
+                    intCount += 1
+                    ' The counter changes only on an opening tag, so the closing tag on a later line
+                    ' gets the same name: the first block becomes DeductSec481, the next DeductSec482.
+                    strEleName = "DeductSec48" & intCount
+                End If
 
-            strRowData = Replace(strRowData, "DeductSec48", strEleName)
-            strRowData = Replace(strRowData, "DedUs10Detail", "DedUs10Detail" & strSplitFld)
-            'Create New Fle with EleName after  DeductSec48
-            If InStr(strRowData, "DedFromUndertaking") > 0 Then
-                'Open Tag
-                swPrintTaxes.WriteLine(Space(10) & "<ITRForm:DedFromUnder>")
-                ' Each DedFromUndertaking line is wrapped in its own DedFromUnder element.
-                swPrintTaxes.WriteLine(Space(1) & strRowData)
-                'Close Tag
-                swPrintTaxes.WriteLine(Space(10) & "</ITRForm:DedFromUnder>")
-            Else
-                swPrintTaxes.WriteLine(strRowData)
-            End If
+                strRowData = Replace(strRowData, "DeductSec48", strEleName)
+                strRowData = Replace(strRowData, "DedUs10Detail", "DedUs10Detail" & strSplitFld)
+                'Create New Fle with EleName after  DeductSec48
+                If InStr(strRowData, "DedFromUndertaking") > 0 Then
+                    'Open Tag
+                    swPrintTaxes.WriteLine(Space(10) & "<ITRForm:DedFromUnder>")
+                    ' Each DedFromUndertaking line is wrapped in its own DedFromUnder element.
+                    swPrintTaxes.WriteLine(Space(1) & strRowData)
+                    'Close Tag
+                    swPrintTaxes.WriteLine(Space(10) & "</ITRForm:DedFromUnder>")
+                Else
+                    swPrintTaxes.WriteLine(strRowData)
+                End If
 
-        Loop Until strRowData Is Nothing
+            Loop Until strRowData Is Nothing
 
-        ' Flushing and closing release the output file so the returned path can be opened by the
-        ' caller.
-        swPrintTaxes.Flush()
-        swPrintTaxes.Close()
-        St.Close()
+            ' Flushing and closing release the output file so the returned path can be opened by the
+            ' caller.
+            swPrintTaxes.Flush()
+            swPrintTaxes.Close()
+            St.Close()
+        End Using
 
         Return "C:\Temp\PrintXml.xml"
 

@@ -9,9 +9,11 @@ Public Class Module1Tests
         Assert.True(ValidateFld(strValue, "LONG", "No", "", "", "", ""))
         strValue = "12.5"
         Assert.False(ValidateFld(strValue, "LONG", "No", "", "", "", ""))
+        strValue = "12345"
+        Assert.False(ValidateFld(strValue, "STRING", "No", "", "4", "", ""))
         strValue = "123"
         strExlValue = "12345"
-        Assert.False(ValidateFld(strValue, "STRING", "No", "", "4", "", ""))
+        Assert.True(ValidateFld(strValue, "STRING", "No", "", "4", "", ""))
     End Sub
 
     <Fact>
