@@ -356,12 +356,12 @@ Module Module1
        Return "C:\Temp\PrintXml.xml"
    End Function
    Public Sub ChangeDate()
-       Dim xlocela As Integer
+       Dim intLCID As Integer
        Try
-           xlocela = GetSystemDefaultLCID()
+           intLCID = GetSystemDefaultLCID()
            ' LCType 31 is LOCALE_SSHORTDATE, the system short date format. The End that follows
            ' stops the program at once, so the new format applies on the next start.
-           SetLocaleInfo(xlocela, 31, "dd/MM/yyyy")
+           SetLocaleInfo(intLCID, 31, "dd/MM/yyyy")
            MsgBox("Date Format Changed Successfully. Please run eTdsWizard again", vbInformation)
            End
        Catch ex As Exception

@@ -494,20 +494,20 @@ Module Module1
     ''' whole application, so the user has to start it again.
     ''' </summary>
     Public Sub ChangeDate()
-        Dim hex300 As Integer
+        Dim intLCID As Integer
         Try
             'Secrets:- VB Say's Date=31/12/2007 & Excel Says Date=12/31/2007 etc
             'But windows does all nonsense. If u represent short date as  MM/dd/yyyy , u get as you normally get
             'But short date as ay other (yyyy/MM/dd) or LongLong date format , then Excel shows U<X during insert
             'Hence Changing short date format =  dd/MM/yyyy (Careful of / in date, windows manage it so in previous particular sequence
             'this constant indicate locales short date format(The format of date that you use)
-            Const ret As Integer = 31
+            Const LOCALE_SSHORTDATE As Integer = 31
             Const sDate As String = "dd/MM/yyyy" 'look this format (Constant)
 
             ' Uses the system default locale, not the current user's.
-            hex300 = GetSystemDefaultLCID() ' or System based on which country style
+            intLCID = GetSystemDefaultLCID() ' or System based on which country style
 
-            SetLocaleInfo(hex300, ret, sDate)
+            SetLocaleInfo(intLCID, LOCALE_SSHORTDATE, sDate)
             MsgBox("Date Format Changed Successfully. Please run eTdsWizard again", MsgBoxStyle.Information)
             End
 
