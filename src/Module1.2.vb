@@ -224,24 +224,24 @@ Module Module1
 
        Dim objRow() As Object
        Dim objrows As Object
-       Dim Isword As Integer
+       Dim intSheetCount As Integer
        Dim intColumnCount As Integer
 
        Dim objUsedRange As Object
 
        Dim objcolumns As Object
        Dim objrange As Object
-       Dim objSheet As Object
+       Dim objHyperlinks As Object
        Dim cellHyperLink As String
        Dim StrCellRange As String
 
        Try
 
            objWorksheets = objDelWorkBook.Worksheets
-           Isword = objWorksheets.count
-           ReDim objWorksheet(Isword)
+           intSheetCount = objWorksheets.count
+           ReDim objWorksheet(intSheetCount)
 
-           For IntSheetCounter = 1 To Isword - 1
+           For IntSheetCounter = 1 To intSheetCount - 1
 
                objWorksheet(IntSheetCounter) = objWorksheets(IntSheetCounter)
                ' Each intermediate COM object is kept in its own variable so it can be released
@@ -259,8 +259,8 @@ Module Module1
                For IntRowCounter = 1 To lngRowCount
                    objRow(IntRowCounter) = objrows(IntRowCounter)
                    objrange = objRow(IntRowCounter).Cells(6)
-                   objSheet = objrange.Hyperlinks
-                   If objSheet.Count > 0 Then
+                   objHyperlinks = objrange.Hyperlinks
+                   If objHyperlinks.Count > 0 Then
                        Dim hyp As Object = objrange.Hyperlinks(1)
                        cellHyperLink = hyp.Address
                        Dim cel As Object = objRow(IntRowCounter).Cells
@@ -270,7 +270,7 @@ Module Module1
                        ReleaseComObject(cel)
                        ReleaseComObject(hyp)
                    End If
-                   ReleaseComObject(objSheet)
+                   ReleaseComObject(objHyperlinks)
                    ReleaseComObject(objrange)
                    ReleaseComObject(objRow(IntRowCounter))
                Next

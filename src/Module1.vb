@@ -300,33 +300,33 @@ Module Module1
         Try
             Dim lngIndex As Long
             Dim objSheet() As Object, objRow() As Object
-            Dim colCell As Object, colColumn As Object, colLink As Object, objRange As Object
+            Dim colSheet As Object, colColumn As Object, colRow As Object, objRange As Object
             Dim objLink As Object, objCell As Object
             Dim colRowCell As Object, objTextCell As Object, objHyperlink As Object
             Dim strCelAdd As String, strCelVal As String
             Dim i, j As Long
-            Dim NumRow, NumCol As Integer
+            Dim NumSheet, NumCol As Integer
             Dim NumRows As Long
             Dim strSheetName As String
 
 
             ' Retrieve the collection of worksheets. 
-            colCell = objDelWorkBook.Worksheets
+            colSheet = objDelWorkBook.Worksheets
 
             ' Set up the array to hold the worksheet objects. 
-            NumRow = colCell.count
+            NumSheet = colSheet.count
             ' The array is sized one past the sheet count so the 1-based Excel indexes can be used
             ' directly.
-            ReDim objSheet(NumRow)
+            ReDim objSheet(NumSheet)
 
-            For i = 1 To NumRow - 1
+            For i = 1 To NumSheet - 1
                 ' Get an object representation of each worksheet.
                 '* Has to have the element argument to specify which worksheet. 
-                objSheet(i) = colCell(i)
+                objSheet(i) = colSheet(i)
 
                 ' Get an object representation of each worksheet used range.
                 ' This object has both row and column properties (collections).
-                objRange = colCell(i).UsedRange
+                objRange = colSheet(i).UsedRange
 
                 strSheetName = objSheet(i).name
 
@@ -337,15 +337,15 @@ Module Module1
 
                 Debug.WriteLine(i)
 
-                colLink = objRange.Rows
-                NumRows = colLink.Count
+                colRow = objRange.Rows
+                NumRows = colRow.Count
 
                 ' So loop row by row to find the ones with 
                 ' hyperlinks.
                 ReDim objRow(CType(NumRows, Integer))
                 ' Excel collections are 1-based, so rows run from 1 to the row count.
                 For j = 1 To NumRows
-                    objRow(j) = colLink(j)
+                    objRow(j) = colRow(j)
 
                     ' Cells(6) is the sixth cell counted from the left edge of the used range, not
                     ' always column F.
@@ -377,7 +377,7 @@ Module Module1
 
                 'Cleanup column object
                 ReleaseComObject(colColumn)
-                ReleaseComObject(colLink)
+                ReleaseComObject(colRow)
                 ReleaseComObject(objRange)
                 ' Each sheet's range, rows and columns are released before the sheet itself.
                 ReleaseComObject(objSheet(i))
@@ -386,7 +386,7 @@ Module Module1
             Erase objSheet
             'Cleanup Sheet Object
 
-            ReleaseComObject(colCell)
+            ReleaseComObject(colSheet)
 
             'Cleanup workbook
             objDelWorkBook.Close(False)
