@@ -342,7 +342,7 @@ Module Module1
 
                 ' So loop row by row to find the ones with 
                 ' hyperlinks.
-                ReDim objRow(CType(NumRows, Integer))
+                ReDim objRow(NumRows)
                 ' Excel collections are 1-based, so rows run from 1 to the row count.
                 For j = 1 To NumRows
                     objRow(j) = colRow(j)
