@@ -306,21 +306,21 @@ Module Module1
        Dim i As Integer
        Dim i2 As Short
        Dim tempStr, DedType As String
-       Dim tempStr2 As String
-       Dim tempStrNext As String
+       Dim strPrevRowData As String
+       Dim strEleName As String
        ' Output always goes to C:\Temp\PrintXml.xml, which is overwritten on each call; the same
        ' path is returned.
-       Using writeXsd As New IO.StreamWriter("C:\Temp\PrintXml.xml"), xmlDoc As New StreamReader(strBaseFile)
+       Using swPrintTaxes As New IO.StreamWriter("C:\Temp\PrintXml.xml"), srBaseFile As New StreamReader(strBaseFile)
            i = 0
-           tempStrNext = "DeductSec48"
+           strEleName = "DeductSec48"
            Do
-               tempStr = xmlDoc.ReadLine
+               tempStr = srBaseFile.ReadLine
                If InStr(tempStr, "ITRForm:ScheduleBFLA", CompareMethod.Binary) > 0 Then SchedBFLA = True
-               ' tempStr2 still holds the previous line here, so the deduction type comes from the
+               ' strPrevRowData still holds the previous line here, so the deduction type comes from the
                ' line before the one being written.
-               i2 = InStr(tempStr2, "<ITRForm:Deduct", CompareMethod.Binary)
+               i2 = InStr(strPrevRowData, "<ITRForm:Deduct", CompareMethod.Binary)
                If i2 > 0 Then
-                   DedType = Replace(Trim(tempStr2).Substring(i2 + 2), ">", "")
+                   DedType = Replace(Trim(strPrevRowData).Substring(i2 + 2), ">", "")
                End If
                If SchedBFLA Then
                    If InStr(tempStr, "HP>", CompareMethod.Binary) > 0 Or InStr(tempStr, "BusProfInclSpecProf>", CompareMethod.Binary) > 0 Or InStr(tempStr, "STCG>", CompareMethod.Binary) > 0 Or InStr(tempStr, "STCG>", CompareMethod.Binary) > 0 Or InStr(tempStr, "LTCG>", CompareMethod.Binary) > 0 Or InStr(tempStr, "OthSrcInclRaceHorse>", CompareMethod.Binary) > 0 Then
@@ -331,27 +331,27 @@ Module Module1
                    End If
 
                End If
-               tempStr2 = tempStr
+               strPrevRowData = tempStr
                ' Each opening DeductSec48 tag bumps the suffix, so the first block becomes
                ' DeductSec481 and the second DeductSec482. Lines in between, including the closing
                ' tag, take the current suffix.
                If InStr(tempStr, "<ITRForm:DeductSec48>", CompareMethod.Binary) > 0 Then
                    i = i + 1
-                   tempStrNext = "DeductSec48" & i
+                   strEleName = "DeductSec48" & i
                End If
-               tempStr = Replace(tempStr, "DeductSec48", tempStrNext)
+               tempStr = Replace(tempStr, "DeductSec48", strEleName)
                tempStr = Replace(tempStr, "DedUs10Detail", "DedUs10Detail" & DedType)
                If InStr(tempStr, "DedFromUndertaking") > 0 Then
-                   writeXsd.WriteLine(Space(10) & "<ITRForm:DedFromUnder>")
-                   writeXsd.WriteLine(Space(1) & tempStr)
-                   writeXsd.WriteLine(Space(10) & "</ITRForm:DedFromUnder>")
+                   swPrintTaxes.WriteLine(Space(10) & "<ITRForm:DedFromUnder>")
+                   swPrintTaxes.WriteLine(Space(1) & tempStr)
+                   swPrintTaxes.WriteLine(Space(10) & "</ITRForm:DedFromUnder>")
                Else
-                   writeXsd.WriteLine(tempStr)
+                   swPrintTaxes.WriteLine(tempStr)
                End If
            Loop While tempStr IsNot Nothing
-           writeXsd.Flush()
-           writeXsd.Close()
-           xmlDoc.Close()
+           swPrintTaxes.Flush()
+           swPrintTaxes.Close()
+           srBaseFile.Close()
        End Using
        Return "C:\Temp\PrintXml.xml"
    End Function

@@ -415,26 +415,26 @@ Module Module1
         Dim bln48Work As Boolean = False
 
         'Create temp File
-        Using swPrintTaxes As New StreamWriter("C:\Temp\PrintXml.xml"), St As New StreamReader(strBaseFile)
+        Using swPrintTaxes As New StreamWriter("C:\Temp\PrintXml.xml"), srBaseFile As New StreamReader(strBaseFile)
 
             Dim intCount As Integer
-            Dim strEleName, strSplitFld, strNEle As String, strRowData As String
+            Dim strEleName, strSplitFld, strPrevRowData As String, strRowData As String
             Dim pos As Short
 
             intCount = 0
             strEleName = "DeductSec48"
             Do
                 'Get rtf data
-                strRowData = St.ReadLine
+                strRowData = srBaseFile.ReadLine
 
                 'if Form is ScheduleBFLA, then deleting 'HP>' inside DeductSec48
                 If InStr(strRowData, "ITRForm:ScheduleBFLA", CompareMethod.Binary) > 0 Then bln48Work = True
 
-                ' strNEle still holds the previous line here because it is updated only further down.
+                ' strPrevRowData still holds the previous line here because it is updated only further down.
                 ' The suffix taken from a "<ITRForm:Deduct..." line stays in use for later lines until
                 ' another such line appears.
-                pos = InStr(strNEle, "<ITRForm:Deduct")
-                If pos > 0 Then strSplitFld = Replace(Trim(strNEle).Substring(pos + 2), ">", "")
+                pos = InStr(strPrevRowData, "<ITRForm:Deduct")
+                If pos > 0 Then strSplitFld = Replace(Trim(strPrevRowData).Substring(pos + 2), ">", "")
 
                 ' Once a ScheduleBFLA line has been seen, the flag stays on for every later line of
                 ' the file.
@@ -453,7 +453,7 @@ Module Module1
                     End If
                 End If
 
-                strNEle = strRowData
+                strPrevRowData = strRowData
 
                 If InStr(strRowData, "<ITRForm:DeductSec48>") > 0 Then
                     intCount += 1
@@ -482,7 +482,7 @@ Module Module1
             ' caller.
             swPrintTaxes.Flush()
             swPrintTaxes.Close()
-            St.Close()
+            srBaseFile.Close()
         End Using
 
         Return "C:\Temp\PrintXml.xml"
