@@ -405,18 +405,18 @@ Module Module1
    Public Sub KillProcess(Optional ByVal mID As String = "")
        Dim Excelproc() As Process
        Dim print As Boolean = False
-       Dim strCria As String
+       Dim strID As String
        Try
            ' With no id given, the stored strProcessID is used. If that is empty too, CDbl throws
            ' and the empty handler ends the call without killing anything.
            If mID = "" Then
-               strCria = strProcessID
+               strID = strProcessID
            Else
-               strCria = mID
+               strID = mID
            End If
            Excelproc = Process.GetProcessesByName("Excel")
            For Each excel In Excelproc
-               If CDbl(strCria) = excel.Id Then
+               If CDbl(strID) = excel.Id Then
                    excel.Kill()
                    Exit Sub
                End If
