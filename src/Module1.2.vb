@@ -82,17 +82,17 @@ Module Module1
            Case "DATE"
                strValue = StrbaseVal
                If IsDate(strValue) = False Then Return False
-               Dim tempMin As String
-               tempMin = StrbaseVal
+               Dim strDefDate As String
+               strDefDate = StrbaseVal
                ' MinVal and MaxVal here are the module-level fields, not ValidateFld's parameters
                ' of the same names, so they must be set before a DATE check.
                If IsDate(MinVal) Then
-                   If CDate(MinVal) > CDate(tempMin) Then
+                   If CDate(MinVal) > CDate(strDefDate) Then
                        Return False
                    End If
                End If
                If IsDate(MaxVal) Then
-                   If CDate(MaxVal) < CDate(tempMin) Then
+                   If CDate(MaxVal) < CDate(strDefDate) Then
                        Return False
                    End If
                End If
